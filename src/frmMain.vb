@@ -237,6 +237,24 @@ REDO:
             RenderThread.CancelAsync()
         End Try
     End Sub
+    ''' <summary>
+    ''' Samples the frame every resolution pixels across and down from (0, 0). Each sample keeps its
+    ''' point, that pixel's colour and its own position in the list as index.
+    ''' </summary>
+    Private Function analyzeImage(ByVal img As Bitmap) As List(Of imageData)
+        Dim returnList As New List(Of imageData)
+        Dim currentPoint As imageData
+
+        For y = 0 To img.Height - 1 Step resolution
+            For x = 0 To img.Width - 1 Step resolution
+                currentPoint.location = New Point(x, y)
+                currentPoint.clr = img.GetPixel(x, y)
+                currentPoint.index = returnList.Count
+                returnList.Add(currentPoint)
+            Next
+        Next
+        Return returnList
+    End Function
     Private Function generatePixelList() As List(Of pixel)
         Dim tempList As New List(Of pixel)
         Dim renderList As New List(Of pixel)
