@@ -221,7 +221,7 @@ REDO:
                     End If
                     ' Each output keeps its input file name, so numbering is preserved in
                     ' outputDir.
-                    builtImage.Save(outputDir & "\" & fileList.Item(currentFrame).Split("\")(fileList.Item(currentFrame).Split("\").Length - 1))
+                    builtImage.Save(IO.Path.Combine(outputDir, IO.Path.GetFileName(fileList.Item(currentFrame))))
                     currentFrame += 1
                     ' Progress is frames done over Count - 1, so with 10 files frame 5 reports 5 /
                     ' 9 * 100 ≈ 56. The last frame gives 10 / 9 * 100 ≈ 111, which ProgressChanged
