@@ -88,6 +88,8 @@ RESCAN:
                 End If
             Next
         Next
+        ipg.Dispose()
+        sampleImage.Dispose()
         Return sortedChars
     End Function
     ''' <summary>
@@ -109,7 +111,8 @@ RESCAN:
                 gr = Graphics.FromImage(builtImage)
                 ' generatePixelList in the worker reads imagePoints, so it must be filled before
                 ' RunWorkerAsync.
-                imagePoints = analyzeImage(New Bitmap(fileList.Item(0)))
+                imagePoints = analyzeImage(sampleImage)
+                sampleImage.Dispose()
                 If RenderThread.IsBusy Then
                     RenderThread.CancelAsync()
                     RenderThread.RunWorkerAsync()
@@ -124,8 +127,8 @@ RESCAN:
     End Sub
 
     Private Sub RenderThread_DoWork(sender As System.Object, e As System.ComponentModel.DoWorkEventArgs) Handles RenderThread.DoWork
+        Dim currentFrame As Integer
         Try
-            Dim currentFrame As Integer
             Dim backgroundBrush As SolidBrush
             Dim asciiList As List(Of charData)
             Dim pDir As Point
@@ -151,7 +154,9 @@ RESCAN:
                 Thread.Sleep(10)
 
                 Dim ipIndex As Long = 0
-                imagePoints = analyzeImage(New Bitmap(fileList.Item(currentFrame)))
+                Using frameImage As New Bitmap(fileList.Item(currentFrame))
+                    imagePoints = analyzeImage(frameImage)
+                End Using
                 ' Preview_Paint locks the same bitmap, so the UI thread never draws it while gr is
                 ' writing a frame.
                 SyncLock builtImage
@@ -233,8 +238,9 @@ REDO:
             End While
         Catch ex As Exception
             ' After the last frame, fileList.Item(currentFrame) throws, and this handler is what
-            ' ends the render loop.
+            ' ends the render loop. An error before that goes on to RunWorkerCompleted.
             RenderThread.CancelAsync()
+            If currentFrame < fileList.Count Then Throw
         End Try
     End Sub
     ''' <summary>
@@ -271,7 +277,7 @@ REDO:
         Next
         ' Moves the entries into a random draw order so overlapping dots layer unevenly.
         Do While tempList.Count <> 0
-            Dim index As Integer = RandomClass.Next(0, tempList.Count - 1)
+            Dim index As Integer = RandomClass.Next(0, tempList.Count)
             renderList.Add(tempList.Item(index))
             tempList.RemoveAt(index)
         Loop
@@ -338,6 +344,7 @@ REDO:
         btnRender.Text = "Render"
         Progress.Value = 0
         gr.Clear(Color.Black)
+        If e.Error IsNot Nothing Then MsgBox(e.Error.Message)
     End Sub
 
     Private Sub cmbEffect_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cmbEffect.SelectedIndexChanged
