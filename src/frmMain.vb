@@ -171,7 +171,7 @@ RESCAN:
                         gr.SmoothingMode = SmoothingMode.AntiAlias
 
                         Select Case currentEffect
-                            Case 0
+                            Case EffectType.Pointillism
 REDO:
                                 Try
                                     ' imagePixels comes from an earlier frame's points. If this
@@ -192,7 +192,7 @@ REDO:
                                     imagePixels = generatePixelList()
                                     GoTo REDO
                                 End Try
-                            Case 1
+                            Case EffectType.Ascii
                                 For i = 0 To imagePoints.Count - 1
                                     If isColor = True Then
                                         backgroundBrush = New SolidBrush(imagePoints.Item(i).clr)
