@@ -312,7 +312,7 @@ REDO:
                 While (My.Computer.FileSystem.FileExists(filename & filenum & extension))
                     fileList.Add(filename & filenum & extension)
                     ' Keeps the digit width, so 0007 is followed by 0008.
-                    filenum = addZeros(CInt((filenum)) + 1, ix)
+                    filenum = addZeros(CInt(filenum) + 1, ix)
                 End While
                 btnRender.Enabled = True
             Else
@@ -325,12 +325,11 @@ REDO:
     ''' Left-pads with zeros to length, so (8, 4) gives "0008". Wider numbers are not cut.
     ''' </summary>
     Private Function addZeros(ByVal number As Integer, ByVal length As Integer) As String
-        Dim returnInt As String = CInt(number)
-        Do While returnInt.Length < length
-            returnInt = "0" & returnInt
+        Dim returnString As String = number
+        Do While returnString.Length < length
+            returnString = "0" & returnString
         Loop
-        returnInt = CStr(returnInt)
-        Return returnInt
+        Return returnString
     End Function
 
     Private Sub RenderThread_ProgressChanged(sender As System.Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles RenderThread.ProgressChanged
