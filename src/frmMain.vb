@@ -48,7 +48,7 @@ Public Class frmMain
     ''' </summary>
     Private Function analyzeFont(ByVal fnt As Font) As List(Of charData)
         Dim sampleImage As New Bitmap(32, 32)
-        Dim ipg As Graphics = Graphics.FromImage(sampleImage)
+        Dim sampleGraphics As Graphics = Graphics.FromImage(sampleImage)
 
         Dim filledChars As New List(Of charData)
         Dim sortedChars As New List(Of charData)
@@ -58,15 +58,14 @@ Public Class frmMain
             currentSample.whitePixels = 0
             currentSample.chr = Chr(i)
 
-            ipg.Clear(Color.Black)
-            ipg.DrawString(Chr(i), fnt, Brushes.White, New Point(0, 0))
+            sampleGraphics.Clear(Color.Black)
+            sampleGraphics.DrawString(Chr(i), fnt, Brushes.White, New Point(0, 0))
 
             For y = 0 To sampleImage.Height - 1
                 For x = 0 To sampleImage.Width - 1
-                    Dim temp As Color = sampleImage.GetPixel(x, y)
                     ' Opaque black has the smallest ARGB value of any opaque colour, so any lit
                     ' pixel compares greater.
-                    If temp.ToArgb > Color.Black.ToArgb Then
+                    If sampleImage.GetPixel(x, y).ToArgb > Color.Black.ToArgb Then
                         currentSample.whitePixels += 1
                     End If
                 Next
@@ -88,7 +87,7 @@ RESCAN:
                 End If
             Next
         Next
-        ipg.Dispose()
+        sampleGraphics.Dispose()
         sampleImage.Dispose()
         Return sortedChars
     End Function
