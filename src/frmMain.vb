@@ -128,7 +128,7 @@ RESCAN:
     Private Sub RenderThread_DoWork(sender As System.Object, e As System.ComponentModel.DoWorkEventArgs) Handles RenderThread.DoWork
         Dim currentFrame As Integer
         Try
-            Dim backgroundBrush As SolidBrush
+            Dim glyphBrush As SolidBrush
             Dim asciiList As List(Of charData)
             Dim pDir As Point
             Dim pSize As Size
@@ -194,14 +194,14 @@ REDO:
                             Case EffectType.Ascii
                                 For i = 0 To imagePoints.Count - 1
                                     If isColor = True Then
-                                        backgroundBrush = New SolidBrush(imagePoints.Item(i).clr)
+                                        glyphBrush = New SolidBrush(imagePoints.Item(i).clr)
                                     Else
                                         ' Monochrome glyphs take the opposite of the background
                                         ' colour.
                                         If bgColor = Color.Black Then
-                                            backgroundBrush = Brushes.White
+                                            glyphBrush = Brushes.White
                                         Else
-                                            backgroundBrush = Brushes.Black
+                                            glyphBrush = Brushes.Black
                                         End If
                                     End If
                                     ' The glyph font size is resolution - 1, and a Font needs a
@@ -215,10 +215,10 @@ REDO:
                                         ' on black bright pixels get heavy glyphs. The white
                                         ' branch inverts the average.
                                         Dim currentAscii As charData = asciiList.Item(averageRGB(imagePoints.Item(i).clr) * ((asciiList.Count - 1) / 255))
-                                        gr.DrawString(currentAscii.chr, New Font(currentFont.FontFamily, resolution - 1, currentFont.Style), backgroundBrush, imagePoints.Item(i).location)
+                                        gr.DrawString(currentAscii.chr, New Font(currentFont.FontFamily, resolution - 1, currentFont.Style), glyphBrush, imagePoints.Item(i).location)
                                     Else
                                         Dim currentAscii As charData = asciiList.Item((255 - averageRGB(imagePoints.Item(i).clr)) * ((asciiList.Count - 1) / 255))
-                                        gr.DrawString(currentAscii.chr, New Font(currentFont.FontFamily, resolution - 1, currentFont.Style), backgroundBrush, imagePoints.Item(i).location)
+                                        gr.DrawString(currentAscii.chr, New Font(currentFont.FontFamily, resolution - 1, currentFont.Style), glyphBrush, imagePoints.Item(i).location)
                                     End If
                                 Next
                         End Select
